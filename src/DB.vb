@@ -78,13 +78,14 @@ Public Module DB
         VWSDll.VWSLastFichTstamp = DataRecord.packedTime
     End Sub
 
+    Private ReadOnly champs As Reflection.FieldInfo() = GetType(_DATARECORD).GetFields()
+    Private ReadOnly sql As String = "INSERT INTO datarecord (" & String.Join(",", champs.Select(Function(c) c.Name)) &
+        ") VALUES (" & String.Join(",", champs.Select(Function(c) "@" & c.Name)) & ")"
+
     ''' <summary>
     ''' Stores DataRecord as one row, one column for each field of _DATARECORD.
     ''' </summary>
     Public Sub scharge_DB()
-        Dim champs = GetType(_DATARECORD).GetFields()
-        Dim sql As String = "INSERT INTO datarecord (" & String.Join(",", champs.Select(Function(c) c.Name)) &
-            ") VALUES (" & String.Join(",", champs.Select(Function(c) "@" & c.Name)) & ")"
         Using cn As MySqlConnection = Connexion(), cmd As New MySqlCommand(sql, cn)
             For Each c In champs
                 cmd.Parameters.AddWithValue("@" & c.Name, c.GetValue(DataRecord))
