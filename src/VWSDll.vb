@@ -42,13 +42,18 @@ Public Class VWSDll
             While Not MyReader.EndOfData
                 DB.LastDBTstamp = DB.TstampInit
 
-                currentRow = MyReader.ReadFields()
+                Try
+                    currentRow = MyReader.ReadFields()
+                Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
+                    MsgBox("Line " & ex.Message & " is not valid and will be skipped.")
+                    Continue While
+                End Try
 
                 Dim currentField As String
 
                 Dim s As String()
                 ' Fields are stored from index 1, so s(n) is column n. A row with more than 150
-                ' fields raises IndexOutOfRangeException outside both Try blocks and ends the
+                ' fields raises IndexOutOfRangeException outside the Try blocks and ends the
                 ' method.
                 ReDim s(150)
                 Count = 0
@@ -170,8 +175,11 @@ Public Class VWSDll
                         End If
                     End If
 
+                Catch ex As MySqlException When ex.IsTransient
+                    ' A passing storage error ends this read, so the row is stored at the next one.
+                    Exit Sub
                 Catch ex As Exception
-                    ' Any conversion or storage error skips only this row, and reading continues.
+                    ' Any other conversion or storage error skips only this row, and reading continues.
                     Dim qqq As String = ex.ToString
                     qqq = qqq
                 End Try
@@ -277,6 +285,7 @@ Public Class VWSDll
             Try
 
                 Dim f As New FileInfo(NomFich)
+                If Not f.Exists Then Throw New FileNotFoundException(NomFich)
                 D_F = f.LastWriteTime
                 Date_fichier = True
                 Exit For

@@ -37,6 +37,7 @@ Public Class VWS2SQLTests
         Dim chrono = Stopwatch.StartNew()
         Assert.False(VWSDll.Date_fichier(""))
         Assert.True(chrono.ElapsedMilliseconds >= 4900)
+        Assert.False(VWSDll.Date_fichier(fichier & ".absent"))
         Assert.True(VWSDll.Date_fichier(fichier))
         Assert.Equal(File.GetLastWriteTime(fichier), VWSDll.D_F)
     End Sub
@@ -61,9 +62,13 @@ Public Class VWS2SQLTests
     End Sub
 
     <Fact>
-    Sub Lit_Fichier_SkipsARowOutOfRangeAndCountsRainFromTheLastStored()
-        File.WriteAllLines(fichier, {entete, Ligne("201501011230", "12.5"), Ligne("201501011300", "13", UV:="300"), Ligne("201501011330", "14")})
-        VWSDll.Lit_Fichier()
+    Sub Lit_Fichier_SkipsBadRowsAndCountsRainFromTheLastStored()
+        File.WriteAllLines(fichier, {entete, Ligne("201501011230", "12.5"), Ligne("201501011300", "13", UV:="300"), "201501011315,""1""x", Ligne("201501011330", "14")})
+        ' The malformed row's message box is closed as soon as it shows.
+        Using fermeMessage As New Windows.Forms.Timer With {.Interval = 200, .Enabled = True}
+            AddHandler fermeMessage.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) TypeOf f IsNot formexe).ToList().ForEach(Sub(f) f.Close())
+            VWSDll.Lit_Fichier()
+        End Using
         Assert.Equal("1420111800 0;1420115400 1.5", Stockes())
     End Sub
 
