@@ -78,7 +78,7 @@ Public Module DB
         VWSDll.VWSLastFichTstamp = DataRecord.packedTime
     End Sub
 
-    Private ReadOnly champs As Reflection.FieldInfo() = GetType(_DATARECORD).GetFields()
+    Friend ReadOnly champs As Reflection.FieldInfo() = GetType(_DATARECORD).GetFields()
     Private ReadOnly sql As String = "INSERT INTO datarecord (" & String.Join(",", champs.Select(Function(c) c.Name)) &
         ") VALUES (" & String.Join(",", champs.Select(Function(c) "@" & c.Name)) & ")"
 

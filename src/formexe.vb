@@ -39,7 +39,7 @@ Public Class formexe
 
     Public Sub Affiche_Data()
         Dim texte As New System.Text.StringBuilder()
-        For Each c In GetType(DB._DATARECORD).GetFields()
+        For Each c In DB.champs
             texte.AppendLine(c.Name & " = " & CStr(c.GetValue(DB.DataRecord)))
         Next
         TextBoxData.Text = texte.ToString()
