@@ -18,7 +18,7 @@ Public Class VWSDll
     Public Shared F_S As FileStream
 
     Public Shared Sub Lit_Fichier()
-        Dim Count As Integer = Nothing
+        Dim Count As Integer
         Try
             DB.TstampInit = DB.TestTS1()
         Catch ex As Exception
@@ -180,8 +180,6 @@ Public Class VWSDll
                     Exit Sub
                 Catch ex As Exception
                     ' Any other conversion or storage error skips only this row, and reading continues.
-                    Dim qqq As String = ex.ToString
-                    qqq = qqq
                 End Try
                 ' A stop request takes effect between rows.
                 If running = False Then Exit Sub
@@ -197,8 +195,7 @@ Public Class VWSDll
     ''' </summary>
     Private Shared Function DatUTC2TS(recdate As String) As Long
 
-        Dim r As New Date(CInt(recdate.Substring(0, 4)), CInt(recdate.Substring(4, 2)), CInt(recdate.Substring(6, 2)), CInt(recdate.Substring(8, 2)), CInt(recdate.Substring(10, 2)), 0)
-        Dim dt As Date = r
+        Dim dt As New Date(CInt(recdate.Substring(0, 4)), CInt(recdate.Substring(4, 2)), CInt(recdate.Substring(6, 2)), CInt(recdate.Substring(8, 2)), CInt(recdate.Substring(10, 2)), 0)
         Dim UTCTime As Date = dt.ToUniversalTime()
         Dim TZ As TimeZone = TimeZone.CurrentTimeZone
 
@@ -220,10 +217,7 @@ Public Class VWSDll
     ''' </summary>
     Private Shared Function TS2Dat(ByVal TS As UInt64) As String
         Dim dt As Date = New DateTime(1970, 1, 1)
-        Dim dt1 As Date
-
-        dt1 = dt.AddSeconds(TS)
-        Return dt1.ToString("yyyyMMddHHmm")
+        Return dt.AddSeconds(TS).ToString("yyyyMMddHHmm")
 
     End Function
     ''' <summary>
@@ -249,7 +243,7 @@ Public Class VWSDll
                 End Try
             Next
             If i > 5 Then
-                Dim rep As MsgBoxResult = MsgBox("Problème : " & vbCr & "Le fichier est indisponible après 5 essais" & vbCr & "Vous pouvez choisir un autre fichier" & vbCr & " voulez-vous continuer ?", MsgBoxStyle.YesNo, "Problème sur " & fichier & "  :")
+                MsgBox("Problème : " & vbCr & "Le fichier est indisponible après 5 essais" & vbCr & "Vous pouvez choisir un autre fichier" & vbCr & " voulez-vous continuer ?", MsgBoxStyle.YesNo, "Problème sur " & fichier & "  :")
                 Exit Function
 
             End If
@@ -266,7 +260,7 @@ Public Class VWSDll
         D_F = Nothing
         If Date_fichier(NomFich) = False Then
             running = False
-            Dim q As MsgBoxResult = MsgBox("Fichier " & NomFich & "inaccessible !" & vbCr & "Terminer ?", MsgBoxStyle.YesNo, "Terminer ?")
+            MsgBox("Fichier " & NomFich & "inaccessible !" & vbCr & "Terminer ?", MsgBoxStyle.YesNo, "Terminer ?")
             Exit Function
         Else
             History_exists = True
