@@ -201,13 +201,13 @@ Public Class VWSDll
 
         Dim toff As TimeSpan = TZ.GetUtcOffset(UTCTime)
 
-        Dim UTCT_UXT As Date
-        UTCT_UXT = New DateTime(1970, 1, 1)
-        Dim rr As TimeSpan = UTCTime - UTCT_UXT
+        Dim epoch As Date
+        epoch = New DateTime(1970, 1, 1)
+        Dim sinceEpoch As TimeSpan = UTCTime - epoch
         Dim total As Double
 
-        'Increment totsec by toff
-        total = rr.TotalSeconds + toff.Seconds
+        'Increment total by toff
+        total = sinceEpoch.TotalSeconds + toff.Seconds
 
         Return CLng(total)
     End Function
