@@ -14,8 +14,8 @@ Public Class VWSDll
 
 
     Private Shared NumOfRows As Integer
-    Public Shared D_F As DateTime
-    Public Shared F_S As FileStream
+    Public Shared DateFich As DateTime
+    Public Shared FluxHisto As FileStream
 
     Public Shared Sub Lit_Fichier()
         Dim Count As Integer
@@ -225,17 +225,17 @@ Public Class VWSDll
     ''' every retry failed, and the function then returns False.
     ''' </summary>
     Private Shared Function Ouvre_histo(fichier As String) As Boolean
-        F_S = Nothing
+        FluxHisto = Nothing
         Ouvre_histo = False
         Try
-            F_S = File.Open(fichier, FileMode.Open)
+            FluxHisto = File.Open(fichier, FileMode.Open)
             Ouvre_histo = True
         Catch ex As Exception
             Dim i As Int16
             For i = 1 To 5
                 Sleep(1000)
                 Try
-                    F_S = File.Open(fichier, FileMode.Open)
+                    FluxHisto = File.Open(fichier, FileMode.Open)
                     Ouvre_histo = True
                     Exit For
                 Catch ex1 As Exception
@@ -251,13 +251,13 @@ Public Class VWSDll
     End Function
 
     ''' <summary>
-    ''' D_F is cleared. If the file date cannot be read, running is set to False, which stops
+    ''' DateFich is cleared. If the file date cannot be read, running is set to False, which stops
     ''' Lit_Fichier.
     ''' </summary>
     Public Shared Function History_exists(NomFich As String) As Boolean
 
         History_exists = False
-        D_F = Nothing
+        DateFich = Nothing
         If Date_fichier(NomFich) = False Then
             running = False
             MsgBox("Fichier " & NomFich & "inaccessible !" & vbCr & "Terminer ?", MsgBoxStyle.YesNo, "Terminer ?")
@@ -280,7 +280,7 @@ Public Class VWSDll
 
                 Dim f As New FileInfo(NomFich)
                 If Not f.Exists Then Throw New FileNotFoundException(NomFich)
-                D_F = f.LastWriteTime
+                DateFich = f.LastWriteTime
                 Date_fichier = True
                 Exit For
             Catch ex As Exception

@@ -39,7 +39,7 @@ Public Class VWS2SQLTests
         Assert.True(chrono.ElapsedMilliseconds >= 4900)
         Assert.False(VWSDll.Date_fichier(fichier & ".absent"))
         Assert.True(VWSDll.Date_fichier(fichier))
-        Assert.Equal(File.GetLastWriteTime(fichier), VWSDll.D_F)
+        Assert.Equal(File.GetLastWriteTime(fichier), VWSDll.DateFich)
     End Sub
 
     <Fact>
