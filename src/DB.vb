@@ -65,7 +65,7 @@ Public Module DB
     ''' <summary>
     ''' The newest packedTime stored, 0 when the table is empty.
     ''' </summary>
-    Public Function TestTS1() As UInt64
+    Public Function MaxTstamp_DB() As UInt64
         Using cn As MySqlConnection = Connexion(), cmd As New MySqlCommand("SELECT IFNULL(MAX(packedTime), 0) FROM datarecord", cn)
             Return Convert.ToUInt64(cmd.ExecuteScalar())
         End Using
@@ -85,7 +85,7 @@ Public Module DB
     ''' <summary>
     ''' Stores DataRecord as one row, one column for each field of _DATARECORD.
     ''' </summary>
-    Public Sub scharge_DB()
+    Public Sub charge_DB()
         Using cn As MySqlConnection = Connexion(), cmd As New MySqlCommand(sql, cn)
             For Each c In champs
                 cmd.Parameters.AddWithValue("@" & c.Name, c.GetValue(DataRecord))

@@ -20,7 +20,7 @@ Public Class VWSDll
     Public Shared Sub Lit_Fichier()
         Dim Count As Integer
         Try
-            DB.TstampInit = DB.TestTS1()
+            DB.TstampInit = DB.MaxTstamp_DB()
         Catch ex As Exception
 
         End Try
@@ -162,13 +162,13 @@ Public Class VWSDll
 
                             If DataRecord.rain < 0 Then DataRecord.rain = 0
                             ' DB.DataRecord must be set before Calcul_standards and storing.
-                            ' TstampInit advances only after scharge_DB returns, so a row whose
+                            ' TstampInit advances only after charge_DB returns, so a row whose
                             ' storing throws is not marked as stored.
                             DB.DataRecord = DataRecord
                             DB.Calcul_standards()
 
                             formexe.MaJ_textB()
-                            DB.scharge_DB()
+                            DB.charge_DB()
                             formexe.Affiche_Data()
                             DB.TstampInit = DB.DataRecord.packedTime
                             DB.LastDBTstamp = DataRecord.packedTime
